@@ -17,20 +17,17 @@ Public Class JobTests
     <Fact>
     Public Sub PortLists_FilledAndRebuiltOnlyWhenNamesChange()
         Dim lists() As String = {"lstCOMPorts", "lstCOMPorts2"}
-        For Each name As String In lists
-            Dim list As String = name
+        For Each list As String In lists
             Rig.WaitFor(Function() P.Items(list).Contains(Rig.PortName(1)) AndAlso P.Items(list).Contains(Rig.PortName(2)))
             P.Run(Sub() CType(P.Ctl(list), ComboBox).SelectedIndex = CType(P.Ctl(list), ComboBox).Items.Count - 1)
         Next
         Threading.Thread.Sleep(200)
-        For Each name As String In lists
-            Dim list As String = name
+        For Each list As String In lists
             Assert.Equal(P.Items(list).Count - 1, P.Get(Function() CType(P.Ctl(list), ComboBox).SelectedIndex))
         Next
         Process.Start("ln", "-s /dev/null /dev/ttyUSBt0").WaitForExit()
         Try
-            For Each name As String In lists
-                Dim list As String = name
+            For Each list As String In lists
                 Rig.WaitFor(Function() P.Items(list).Contains("/dev/ttyUSBt0"))
                 Assert.Equal(0, P.Get(Function() CType(P.Ctl(list), ComboBox).SelectedIndex))
             Next
