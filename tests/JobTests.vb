@@ -1,7 +1,6 @@
 ' One test a job of ../shared/jobs.md, through Form1's own controls and handlers.
 <Collection("Program")>
 Public Class JobTests
-    Public Const Request As String = ":7880010001BB01CCCCDDDDEEEE1C" & vbCrLf
     Private ReadOnly P As Rig
 
     Public Sub New(ByVal rig As Rig)
@@ -104,14 +103,10 @@ Public Class JobTests
     End Sub
 
     ''' <summary>
-    ''' Starts a collection, answers its request with the frames and returns the lines of the report.
+    ''' Rig.Collect, for collections whose raw text follows a table of two rows.
     ''' </summary>
     Private Function Collect(ByVal button As String, ByVal frames As String) As String()
-        P.Connect(1)
-        P.Click(button)
-        P.Far(1).Expect(Request)
-        P.Far(1).Write(frames)
-        Dim lines() As String = Split(P.Report(), vbCrLf)
+        Dim lines() As String = P.Collect(button, frames)
         ' The raw text received follows the table after two tabs.
         Assert.StartsWith(vbTab & vbTab & ":7881", lines(3))
         Return lines

@@ -5,6 +5,8 @@
 Public Class Rig
     Implements IDisposable
 
+    ' The data request that F4 to F7 send with TextBox2 at "01".
+    Public Const Request As String = ":7880010001BB01CCCCDDDDEEEE1C" & vbCrLf
     Public ReadOnly Form As Form
     Public ReadOnly Far(2) As Device
     Private ReadOnly Socats As New List(Of Process)
@@ -118,6 +120,18 @@ Public Class Rig
                     End Using
                 End Function)
         Return IO.File.ReadAllText(path)
+    End Function
+
+    ''' <summary>
+    ''' Starts a collection on port 1, answers its request with the frames and returns the lines of
+    ''' the report.
+    ''' </summary>
+    Public Function Collect(ByVal button As String, ByVal frames As String) As String()
+        Connect(1)
+        Click(button)
+        Far(1).Expect(Request)
+        Far(1).Write(frames)
+        Return Split(Report(), vbCrLf)
     End Function
 
     Private Shared Function All(ByVal parent As Control) As List(Of Control)

@@ -27,14 +27,10 @@ Public Class RuleTests
 
     <Fact>
     Public Sub Collection_MergesRepeatedOldNumbersByTheReferenceValues()
-        P.Connect(1)
-        P.Click("ButtonF4_1")
-        P.Far(1).Expect(JobTests.Request)
         ' The first repeat is judged against ST (500, 200), later ones against the row before; a
         ' lower old number is dropped.
-        P.Far(1).Write(Rig.Frame(0, 9, 450, 260) & Rig.Frame(0, 9, 520, 150) & Rig.Frame(1, 9, 530, 210) &
-                       Rig.Frame(1, 9, 700, 300) & Rig.Frame(0, 9, 999, 999) & Rig.Frame(2, 3, 0, 0))
-        Dim lines() As String = Split(P.Report(), vbCrLf)
+        Dim lines() As String = P.Collect("ButtonF4_1", Rig.Frame(0, 9, 450, 260) & Rig.Frame(0, 9, 520, 150) & Rig.Frame(1, 9, 530, 210) &
+                                          Rig.Frame(1, 9, 700, 300) & Rig.Frame(0, 9, 999, 999) & Rig.Frame(2, 3, 0, 0))
         Assert.Equal("3C" & vbTab & "0" & vbTab & "9" & vbTab & "520" & vbTab & "150", lines(1))
         Assert.Equal("3C" & vbTab & "1" & vbTab & "9" & vbTab & "530" & vbTab & "210", lines(2))
         Assert.StartsWith(vbTab & vbTab, lines(3))
@@ -44,10 +40,10 @@ Public Class RuleTests
     Public Sub Collection_CutFrameTakesA65535Row_AndTheRunIsRequestedAgain()
         P.Connect(1)
         P.Click("ButtonF7_1")
-        P.Far(1).Expect(JobTests.Request)
+        P.Far(1).Expect(Rig.Request)
         ' The last frame is cut short, so its numbers are not consecutive.
         P.Far(1).Write(Rig.Frame(3, 9, 500, 200) & ":78810000000000")
-        P.Far(1).Expect(JobTests.Request)
+        P.Far(1).Expect(Rig.Request)
         P.Far(1).Write(Rig.Frame(0, 1, 400, 180))
         Dim lines() As String = Split(P.Report(), vbCrLf)
         Assert.Equal("3C" & vbTab & "3" & vbTab & "9" & vbTab & "50.0" & vbTab & "20.0" & vbTab & "1" & vbTab & "2" & vbTab & "30.1" & vbTab & "1008.0" & vbTab & "20.0", lines(1))
@@ -56,13 +52,9 @@ Public Class RuleTests
 
     <Fact>
     Public Sub F7_ConvertsAndAddsLinesForMissingNumbers()
-        P.Connect(1)
-        P.Click("ButtonF7_1")
-        P.Far(1).Expect(JobTests.Request)
         ' Raw light 416, pressure 00 50 3F, temperature 2 E0 01 (positive).
-        P.Far(1).Write(Rig.Frame(0, 9, 500, 200) & Rig.Frame(1, 9, 510, 210, "0001000201A000503FE001") &
-                       Rig.Frame(4, 9, 520, 220) & Rig.Frame(5, 6, 0, 0))
-        Dim lines() As String = Split(P.Report(), vbCrLf)
+        Dim lines() As String = P.Collect("ButtonF7_1", Rig.Frame(0, 9, 500, 200) & Rig.Frame(1, 9, 510, 210, "0001000201A000503FE001") &
+                                          Rig.Frame(4, 9, 520, 220) & Rig.Frame(5, 6, 0, 0))
         Assert.Equal("3C" & vbTab & "1" & vbTab & "9" & vbTab & "51.0" & vbTab & "21.0" & vbTab & "1" & vbTab & "2" & vbTab & "6.9" & vbTab & "1013.0" & vbTab & "43.5", lines(2))
         Assert.Equal("3C" & vbTab & "2", lines(3))
         Assert.Equal("3C" & vbTab & "3", lines(4))
