@@ -12,6 +12,7 @@ Public Class Form1
     Dim OutText_D As String = ""
     Dim ST(10) As Integer
     Dim NowStrData As String = "" '定期読込用受信バッファー
+    Dim NowStrLock As New Object
     Dim ID As String
     ''' <summary>
     ''' Called every tick. The list is rebuilt only when port names or count change, so the
@@ -166,10 +167,14 @@ Public Class Form1
                 SetText(InData)
                 ' Live data for F0 is buffered only in the default mode; F4-F7 parse the text box
                 ' instead.
-                If GM = 0 Then NowStrData = NowStrData + InData
+                If GM = 0 Then
+                    SyncLock NowStrLock
+                        NowStrData = NowStrData + InData
+                    End SyncLock
+                End If
             End If
         Catch ex As Exception
-            btnClose_Click(Me, e)
+            Me.BeginInvoke(New EventHandler(AddressOf btnClose_Click), Me, e)
         End Try
     End Sub
 
@@ -187,7 +192,7 @@ Public Class Form1
                 SetText2(InData)
             End If
         Catch ex As Exception
-            btnClose2_Click(Me, e)
+            Me.BeginInvoke(New EventHandler(AddressOf btnClose2_Click), Me, e)
         End Try
     End Sub
 
@@ -195,8 +200,9 @@ Public Class Form1
     Private Sub SetText(ByVal text As String)
         If Me.txtDataReceived.InvokeRequired Then
             Dim d As New SetTextCallback(AddressOf SetText)
-            ' Invoke blocks this thread until the UI thread has appended the text.
-            Me.Invoke(d, New Object() {text})
+            ' BeginInvoke does not wait for the UI thread, so a Close there never waits on this
+            ' thread.
+            Me.BeginInvoke(d, New Object() {text})
         Else
             Me.txtDataReceived.AppendText(text)
         End If
@@ -204,7 +210,7 @@ Public Class Form1
     Private Sub SetText2(ByVal text As String)
         If Me.txtDataReceived2.InvokeRequired Then
             Dim d As New SetTextCallback(AddressOf SetText2)
-            Me.Invoke(d, New Object() {text})
+            Me.BeginInvoke(d, New Object() {text})
         Else
             Me.txtDataReceived2.AppendText(text)
         End If
@@ -251,10 +257,18 @@ Public Class Form1
     Private Sub ButtonF1_1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonF1_1.Click
         ' Bytes 78 80 01 00 01 and eight FF sum to 2290, F2 mod 256; 0E brings the total to a
         ' multiple of 256.
-        SerialPort1.Write(":7880010001FFFFFFFFFFFFFFFF0E" & vbCrLf) '全灯
+        Try
+            SerialPort1.Write(":7880010001FFFFFFFFFFFFFFFF0E" & vbCrLf) '全灯
+        Catch ex As Exception
+            btnClose_Click(Me, e)
+        End Try
     End Sub
     Private Sub ButtonF1_2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonF1_2.Click
-        SerialPort2.Write(":7880010001FFFFFFFFFFFFFFFF0E" & vbCrLf) '全灯
+        Try
+            SerialPort2.Write(":7880010001FFFFFFFFFFFFFFFF0E" & vbCrLf) '全灯
+        Catch ex As Exception
+            btnClose2_Click(Me, e)
+        End Try
     End Sub
 
 
@@ -270,8 +284,13 @@ Public Class Form1
             K_Cd = K_Cd & Hex(InByte(k))
         Next
         B_F = True
-
-        SerialPort1.Write(K_Cd)
+        Try
+            SerialPort1.Write(K_Cd)
+        Catch ex As Exception
+            ' Nothing was sent, so no reply is to be decoded.
+            B_F = False
+            btnClose_Click(Me, e)
+        End Try
 
     End Sub
     Private Sub ButtonF2_2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonF2_2.Click
@@ -283,12 +302,18 @@ Public Class Form1
             K_Cd = K_Cd & Hex(InByte(k))
         Next
         B_F = True
-        SerialPort2.Write(K_Cd)
+        Try
+            SerialPort2.Write(K_Cd)
+        Catch ex As Exception
+            B_F = False
+            btnClose2_Click(Me, e)
+        End Try
 
     End Sub
     ''' <summary>
-    ''' Two hex digits make one byte. A byte above 127 is read with the next byte as one four-digit
-    ''' double-byte code, and k moves two further so those digits are consumed.
+    ''' Two hex digits make one byte. A Shift_JIS lead byte (above 127, but not A1 to DF, the
+    ''' half-width katakana) is read with the next byte as one four-digit double-byte code, and k
+    ''' moves two further so those digits are consumed.
     ''' </summary>
     Public Function ConvertStr(ByVal InText As String) As String
         Dim Str As String = ""
@@ -296,7 +321,7 @@ Public Class Form1
         For k = 1 To Len(InText) Step 2
             Dim cd As Object
             cd = Val("&H" & Mid(InText, k, 2))
-            If cd > 127 Then
+            If cd > 127 And (cd < &HA1 Or cd > &HDF) Then
                 cd = Val("&H" & Mid(InText, k, 4))
                 k = k + 2
             End If
@@ -322,18 +347,27 @@ Public Class Form1
         LBCC1 = LBCC And &HF
         OutText = ":" & OutText & Hex(LBCC0) & Hex(LBCC1) & vbCrLf
         Call SetText(vbCrLf & "送信" & OutText)
-        SerialPort1.Write(OutText)
+        Try
+            SerialPort1.Write(OutText)
+        Catch ex As Exception
+            btnClose_Click(Me, e)
+        End Try
     End Sub
 
     Private Sub ButtonF4_1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonF4_1.Click
-        ' SetID fills ID for the retries in NexF4_1. With TextBox2 at "01" it equals the literal
-        ' frame below.
+        ' SetID fills ID with the TextBox2 code, for this request and the retries in NexF4_1.
         Call SetID()
-        SerialPort1.Write(":7880010001BB01CCCCDDDDEEEE1C" & vbCrLf)
+        Try
+            SerialPort1.Write(ID)
+        Catch ex As Exception
+            ' No request went out, so no collection starts.
+            btnClose_Click(Me, e)
+            Exit Sub
+        End Try
         f4Time = 0
         f4Time_F = True
         OutText = ""
-        ' The reply is appended through Invoke, which waits until this handler returns, so
+        ' The reply is appended through BeginInvoke, which runs after this handler returns, so
         ' clearing after the write keeps it.
         txtDataReceived.Text = ""
         OutText = OutText & "周期(16進)" & vbTab & "NoOld(16進)" & vbTab & "NoNew(16進)" & vbTab & "湿度(x0.1%)" & vbTab & "温度(0.1℃)" & vbCrLf
@@ -393,8 +427,12 @@ Public Class Form1
                     End Try
                 End If
             Next
-            ' Reads the last captured row, so the window must have yielded at least one frame.
-            ' RCData has 6001 rows for all windows of one run.
+            ' Until a window of the run has yielded a frame, the request is sent again. RCData has
+            ' 6001 rows for all windows of one run.
+            If ii = 0 Then
+                Call NexF4_1()
+                Exit Sub
+            End If
             Nold = RCData(ii - 1, 1) 'No range=0~65536 /Int16
             Nnew = RCData(ii - 1, 2)
             Dim i4 As Integer
@@ -415,15 +453,14 @@ Public Class Form1
                         RCData2(0, i4) = RCData(1, i4)
                     Next
                     iii = 2
-                    i3 = i3 + 1
                 End If
                 ' Rows whose old number equals the current output row are duplicates, and per
-                ' measurement column the closer value is kept. A higher old number opens a new
-                ' row. A lower one is dropped.
+                ' measurement column the closer value is kept. A higher old number, or any after a
+                ' failed row, opens a new row. A lower one is dropped.
                 For k = iii To ii - 1
                     If RCData(k, 1) = RCData2(i3, 1) Then
                         '***********************************************
-                        If k = iii Then '最初は校正値とサンプルに一番近い（差が少ない）データを採用
+                        If i3 = 0 Then '最初は校正値とサンプルに一番近い（差が少ない）データを採用
                             For i4 = 3 To 4
                                 If (Math.Abs(RCData(k, i4) - ST(i4 - 3))) < Math.Abs(RCData2(i3, i4) - ST(i4 - 3)) Then
                                     RCData2(i3, i4) = RCData(k, i4)
@@ -438,7 +475,7 @@ Public Class Form1
                         End If
                         '***********************************************
 
-                    ElseIf RCData(k, 1) > RCData2(i3, 1) Then '16進表示でNoがインクリメント
+                    ElseIf RCData(k, 1) > RCData2(i3, 1) Or RCData2(i3, 1) = 65535 Then '16進表示でNoがインクリメント
                         i3 = i3 + 1
                         For i4 = 0 To 4
                             RCData2(i3, i4) = RCData(k, i4)
@@ -446,7 +483,7 @@ Public Class Form1
                     End If
                 Next
                 '  ---- 印字   ----------------------------------------------------
-                For k = 0 To i3 - 1
+                For k = 0 To i3
                     OutText = OutText _
                         & Hex(RCData2(k, 0)) & vbTab _
                         & Hex(RCData2(k, 1)) & vbTab _
@@ -480,7 +517,12 @@ Public Class Form1
 
     Private Sub ButtonF5_1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonF5_1.Click
         Call SetID()
-        SerialPort1.Write(ID) '連続データ要求==>F4,F5,F6
+        Try
+            SerialPort1.Write(ID) '連続データ要求==>F4,F5,F6
+        Catch ex As Exception
+            btnClose_Click(Me, e)
+            Exit Sub
+        End Try
         f4Time = 0
         f4Time_F = True
         OutText = ""
@@ -526,6 +568,10 @@ Public Class Form1
                     End Try
                 End If
             Next
+            If ii = 0 Then
+                Call NexF4_1()
+                Exit Sub
+            End If
             Nold = RCData(ii - 1, 1) 'No range=0~65536 /Int16
             Nnew = RCData(ii - 1, 2)
             Dim i4 As Integer
@@ -541,12 +587,11 @@ Public Class Form1
                         RCData2(0, i4) = RCData(1, i4)
                     Next
                     iii = 2
-                    i3 = i3 + 1
                 End If
                 For k = iii To ii - 1
                     If RCData(k, 1) = RCData2(i3, 1) Then
                         '***********************************************
-                        If k = iii Then '最初は校正値とサンプルに一番近い（差が少ない）データを採用
+                        If i3 = 0 Then '最初は校正値とサンプルに一番近い（差が少ない）データを採用
                             ' Columns 5 and 6, the DI counts, are referenced to ST(2) and ST(3),
                             ' both 0.
                             For i4 = 3 To 6
@@ -563,7 +608,7 @@ Public Class Form1
                         End If
                         '***********************************************
 
-                    ElseIf RCData(k, 1) > RCData2(i3, 1) Then '16進表示でNoがインクリメント
+                    ElseIf RCData(k, 1) > RCData2(i3, 1) Or RCData2(i3, 1) = 65535 Then '16進表示でNoがインクリメント
                         i3 = i3 + 1
                         For i4 = 0 To 6
                             RCData2(i3, i4) = RCData(k, i4)
@@ -571,7 +616,7 @@ Public Class Form1
                     End If
                 Next
                 '  ---- 印字   ----------------------------------------------------
-                For k = 0 To i3 - 1
+                For k = 0 To i3
                     OutText = OutText _
                         & Hex(RCData2(k, 0)) & vbTab _
                         & Hex(RCData2(k, 1)) & vbTab _
@@ -594,7 +639,12 @@ Public Class Form1
     End Sub
     Private Sub ButtonF6_1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonF6_1.Click
         Call SetID()
-        SerialPort1.Write(ID) '連続データ要求==>F4,F5,F6
+        Try
+            SerialPort1.Write(ID) '連続データ要求==>F4,F5,F6
+        Catch ex As Exception
+            btnClose_Click(Me, e)
+            Exit Sub
+        End Try
         f4Time = 0
         f4Time_F = True
         OutText = ""
@@ -650,6 +700,10 @@ Public Class Form1
                     End Try
                 End If
             Next
+            If ii = 0 Then
+                Call NexF4_1()
+                Exit Sub
+            End If
             Nold = RCData(ii - 1, 1) 'No range=0~65536 /Int16
             Nnew = RCData(ii - 1, 2)
             Dim i4 As Integer
@@ -665,12 +719,11 @@ Public Class Form1
                         RCData2(0, i4) = RCData(1, i4)
                     Next
                     iii = 2
-                    i3 = i3 + 1
                 End If
                 For k = iii To ii - 1
                     If RCData(k, 1) = RCData2(i3, 1) Then
                         '***********************************************
-                        If k = iii Then '最初は校正値とサンプルに一番近い（差が少ない）データを採用
+                        If i3 = 0 Then '最初は校正値とサンプルに一番近い（差が少ない）データを採用
                             ' AI1 in column 7 is referenced to ST(4) = 500.
                             For i4 = 3 To 7
                                 If (Math.Abs(RCData(k, i4) - ST(i4 - 3))) < Math.Abs(RCData2(i3, i4) - ST(i4 - 3)) Then
@@ -686,7 +739,7 @@ Public Class Form1
                         End If
                         '***********************************************
 
-                    ElseIf RCData(k, 1) > RCData2(i3, 1) Then '16進表示でNoがインクリメント
+                    ElseIf RCData(k, 1) > RCData2(i3, 1) Or RCData2(i3, 1) = 65535 Then '16進表示でNoがインクリメント
                         i3 = i3 + 1
                         For i4 = 0 To 7
                             RCData2(i3, i4) = RCData(k, i4)
@@ -694,7 +747,7 @@ Public Class Form1
                     End If
                 Next
                 '  ---- 印字   ----------------------------------------------------
-                For k = 0 To i3 - 1
+                For k = 0 To i3
                     OutText = OutText _
                         & Hex(RCData2(k, 0)) & vbTab _
                         & Hex(RCData2(k, 1)) & vbTab _
@@ -732,7 +785,12 @@ Public Class Form1
 
     Private Sub ButtonF7_1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonF7_1.Click
         Call SetID()
-        SerialPort1.Write(ID) '連続データ要求==>F4,F5,F6,F7
+        Try
+            SerialPort1.Write(ID) '連続データ要求==>F4,F5,F6,F7
+        Catch ex As Exception
+            btnClose_Click(Me, e)
+            Exit Sub
+        End Try
         f4Time = 0
         f4Time_F = True
         OutText = ""
@@ -812,6 +870,10 @@ Public Class Form1
                     End Try
                 End If
             Next
+            If ii = 0 Then
+                Call NexF4_1()
+                Exit Sub
+            End If
             Nold = RCData(ii - 1, 1) 'No range=0~65536 /Int16
             Nnew = RCData(ii - 1, 2)
             Dim i4 As Integer
@@ -827,12 +889,11 @@ Public Class Form1
                         RCData2(0, i4) = RCData(1, i4)
                     Next
                     iii = 2
-                    i3 = i3 + 1
                 End If
                 For k = iii To ii - 1
                     If RCData(k, 1) = RCData2(i3, 1) Then
                         '***********************************************
-                        If k = iii Then '最初は校正値とサンプルに一番近い（差が少ない）データを採用
+                        If i3 = 0 Then '最初は校正値とサンプルに一番近い（差が少ない）データを採用
                             For i4 = 3 To 9
                                 If (Math.Abs(RCData(k, i4) - ST(i4 - 3))) < Math.Abs(RCData2(i3, i4) - ST(i4 - 3)) Then
                                     RCData2(i3, i4) = RCData(k, i4)
@@ -847,7 +908,7 @@ Public Class Form1
                         End If
                         '***********************************************
 
-                    ElseIf RCData(k, 1) > RCData2(i3, 1) Or RCData(k, 1) = 0 Then '16進表示でNoがインクリメント
+                    ElseIf RCData(k, 1) > RCData2(i3, 1) Or RCData(k, 1) = 0 Or RCData2(i3, 1) = 65535 Then '16進表示でNoがインクリメント
                         ' Also reached when the old number is 0, unlike F4-F6, so a counter
                         ' restarting at 0 opens a new row.
                         i3 = i3 + 1
@@ -862,7 +923,7 @@ Public Class Form1
                 Dim HE As Double
                 Dim PRE As Double
                 Dim LIGHT As Double
-                For k = 0 To i3 - 1
+                For k = 0 To i3
                     TI = RCData2(k, 3) / 10
                     TE = RCData2(k, 4) / 10
                     ' HE holds pressure (column 8) and PRE the second temperature (column 9). TI
@@ -877,8 +938,9 @@ Public Class Form1
                     Dim AI_V As Double = 4050818.0 * Math.Pow(LIGHT, -1.342773) '(Lux)
 
                     ' Missing old numbers get lines holding only the previous period and the
-                    ' number. Previous 10 and current 13 add lines for 11 and 12.
-                    If k > 1 AndAlso RCData2(k, 1) > RCData2(k - 1, 1) + 1 And RCData2(k, 1) > 1 Then
+                    ' number. Previous 10 and current 13 add lines for 11 and 12. A failed row
+                    ' (65535) gets none.
+                    If k > 0 AndAlso RCData2(k, 1) > RCData2(k - 1, 1) + 1 And RCData2(k, 1) > 1 And RCData2(k, 1) < 65535 Then
                         For i4 = 1 To RCData2(k, 1) - RCData2(k - 1, 1) - 1
                             OutText = OutText _
                            & Hex(RCData2(k - 1, 0)) & vbTab _
@@ -923,7 +985,9 @@ Public Class Form1
         InText = String.Copy(NowStrData)
         ii = 0
         Dim jj As Integer = 0
-        For k = 1 To InText.Length - 5
+        ' Only a frame that reaches one past its last field is parsed, so a trailing partial
+        ' frame waits for the next tick.
+        For k = 1 To InText.Length - 89
             If Mid(InText, CInt(k), 5) = ":7881" Then
                 Try
                     RCData(ii, 0) = CInt("&H" & Mid(InText, CInt(k + 47), 4)) '周期(16進)
@@ -949,18 +1013,18 @@ Public Class Form1
                     ii = ii + 1
                     ff = 1
                     ' Remove(0, jj) below drops the first k + 89 characters, one past the last
-                    ' field of the last good frame. A trailing partial frame therefore waits for
-                    ' the next tick. With no good frame jj stays 0 and nothing is removed.
+                    ' field of the last good frame. With no good frame jj stays 0 and nothing is
+                    ' removed.
                     jj = CInt(k + 89)
                 Catch ex As Exception
-                    ' A failed frame advances ii without writing its row, so the display shows
-                    ' whatever that row last held.
-                    ii = ii + 1
+                    ' A failed frame takes no row, so nothing stale is shown for it.
                 End Try
 
             End If
         Next
-        NowStrData = NowStrData.Remove(0, jj)
+        SyncLock NowStrLock
+            NowStrData = NowStrData.Remove(0, jj)
+        End SyncLock
         '---
         If ff = 1 Then
             For k = 0 To ii - 1

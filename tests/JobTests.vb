@@ -55,6 +55,17 @@ Public Class JobTests
             P.Far(port).Write("ping" & port)
             Rig.WaitFor(Function() P.Text(box).EndsWith("ping" & port))
             Assert.InRange(CDate(P.Text("TextBox_T" & port)), Date.Now.AddSeconds(-5), Date.Now)
+            ' While the UI thread is busy the port is still read, so a Close there, which on the .NET
+            ' Framework waits for the receiver, cannot hang.
+            Dim serial As IO.Ports.SerialPort = P.Form.GetType().GetProperty("SerialPort" & port, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(P.Form)
+            Assert.Equal(0, P.Get(Function()
+                                      For Each chunk As String In {"x", "y"}
+                                          P.Far(port).Write(chunk)
+                                          Threading.Thread.Sleep(300)
+                                      Next
+                                      Return serial.BytesToRead
+                                  End Function))
+            Rig.WaitFor(Function() P.Text(box).EndsWith("ping" & port & "xy"))
         Next
     End Sub
 
@@ -71,6 +82,10 @@ Public Class JobTests
     <Fact>
     Public Sub F1_SendsTheAllLightsFrame()
         For Each port As Integer In {1, 2}
+            ' With the port closed nothing is sent and the controls stay as after Close.
+            If P.Enabled(Rig.Named("btnClose", port)) Then P.Click(Rig.Named("btnClose", port))
+            P.Click(Rig.Named("ButtonF1", port))
+            Assert.True(P.Enabled(Rig.Named("btnConnect", port)))
             P.Connect(port)
             P.Click(Rig.Named("ButtonF1", port))
             P.Far(port).Expect(":7880010001FFFFFFFFFFFFFFFF0E" & vbCrLf)
@@ -103,12 +118,22 @@ Public Class JobTests
     End Sub
 
     ''' <summary>
-    ''' Rig.Collect, for collections whose raw text follows a table of two rows.
+    ''' Starts a collection on port 1 for the code 14 in TextBox2, answers its request with the
+    ''' frames and returns the lines of the report, for collections of three rows.
     ''' </summary>
     Private Function Collect(ByVal button As String, ByVal frames As String) As String()
-        Dim lines() As String = P.Collect(button, frames)
+        P.Connect(1)
+        P.SetText("TextBox2", "14")
+        Try
+            P.Click(button)
+            P.Far(1).Expect(":7880010001BB14CCCCDDDDEEEE09" & vbCrLf)
+        Finally
+            P.SetText("TextBox2", "01")
+        End Try
+        P.Far(1).Write(frames)
+        Dim lines() As String = Split(P.Report(), vbCrLf)
         ' The raw text received follows the table after two tabs.
-        Assert.StartsWith(vbTab & vbTab & ":7881", lines(3))
+        Assert.StartsWith(vbTab & vbTab & ":7881", lines(4))
         Return lines
     End Function
 
@@ -118,6 +143,7 @@ Public Class JobTests
         Assert.Equal("周期(16進)" & vbTab & "NoOld(16進)" & vbTab & "NoNew(16進)" & vbTab & "湿度(x0.1%)" & vbTab & "温度(0.1℃)", lines(0))
         Assert.Equal("3C" & vbTab & "0" & vbTab & "A" & vbTab & "500" & vbTab & "200", lines(1))
         Assert.Equal("3C" & vbTab & "1" & vbTab & "A" & vbTab & "510" & vbTab & "202", lines(2))
+        Assert.Equal("3C" & vbTab & "9" & vbTab & "A" & vbTab & "520" & vbTab & "204", lines(3))
     End Sub
 
     <Fact>
@@ -134,18 +160,9 @@ Public Class JobTests
 
     <Fact>
     Public Sub F7_CollectsWeatherForTheCodeInTextBox2()
-        P.Connect(1)
-        P.SetText("TextBox2", "14")
-        Try
-            P.Click("ButtonF7_1")
-            P.Far(1).Expect(":7880010001BB14CCCCDDDDEEEE09" & vbCrLf)
-        Finally
-            P.SetText("TextBox2", "01")
-        End Try
-        P.Far(1).Write(Rig.Frame(0, 10, 500, 200) & Rig.Frame(1, 10, 510, 202) & Rig.Frame(9, 10, 520, 204))
-        Dim lines() As String = Split(P.Report(), vbCrLf)
+        Dim lines() As String = Collect("ButtonF7_1", Rig.Frame(0, 3, 500, 200) & Rig.Frame(1, 3, 510, 202) & Rig.Frame(2, 3, 520, 204))
         ' Humidity, temperature, wind, rain, raw light 833 as lux, pressure 00 00 3F, temperature 2 D0 D5.
-        Assert.Equal("3C" & vbTab & "0" & vbTab & "A" & vbTab & "50.0" & vbTab & "20.0" & vbTab & "1" & vbTab & "2" & vbTab & "30.1" & vbTab & "1008.0" & vbTab & "20.0", lines(1))
+        Assert.Equal("3C" & vbTab & "0" & vbTab & "3" & vbTab & "50.0" & vbTab & "20.0" & vbTab & "1" & vbTab & "2" & vbTab & "30.1" & vbTab & "1008.0" & vbTab & "20.0", lines(1))
     End Sub
 
     <Fact>

@@ -27,13 +27,14 @@ Public Class RuleTests
 
     <Fact>
     Public Sub Collection_MergesRepeatedOldNumbersByTheReferenceValues()
-        ' The first repeat is judged against ST (500, 200), later ones against the row before; a
-        ' lower old number is dropped.
-        Dim lines() As String = P.Collect("ButtonF4_1", Rig.Frame(0, 9, 450, 260) & Rig.Frame(0, 9, 520, 150) & Rig.Frame(1, 9, 530, 210) &
-                                          Rig.Frame(1, 9, 700, 300) & Rig.Frame(0, 9, 999, 999) & Rig.Frame(2, 3, 0, 0))
-        Assert.Equal("3C" & vbTab & "0" & vbTab & "9" & vbTab & "520" & vbTab & "150", lines(1))
+        ' Repeats of the first row are judged against ST (500, 200), those of later rows against
+        ' the row before; a lower old number is dropped.
+        Dim lines() As String = P.Collect("ButtonF4_1", Rig.Frame(0, 9, 450, 260) & Rig.Frame(0, 9, 520, 150) & Rig.Frame(0, 9, 505, 240) &
+                                          Rig.Frame(1, 9, 530, 210) & Rig.Frame(1, 9, 700, 300) & Rig.Frame(0, 9, 999, 999) & Rig.Frame(2, 3, 0, 0))
+        Assert.Equal("3C" & vbTab & "0" & vbTab & "9" & vbTab & "505" & vbTab & "240", lines(1))
         Assert.Equal("3C" & vbTab & "1" & vbTab & "9" & vbTab & "530" & vbTab & "210", lines(2))
-        Assert.StartsWith(vbTab & vbTab, lines(3))
+        Assert.Equal("3C" & vbTab & "2" & vbTab & "3" & vbTab & "0" & vbTab & "0", lines(3))
+        Assert.StartsWith(vbTab & vbTab, lines(4))
     End Sub
 
     <Fact>
@@ -41,13 +42,20 @@ Public Class RuleTests
         P.Connect(1)
         P.Click("ButtonF7_1")
         P.Far(1).Expect(Rig.Request)
+        ' A window with no frame, then one with only a cut frame, whose row is skipped as the first.
+        P.Far(1).Expect(Rig.Request)
+        P.Far(1).Write(":78810000000000")
+        P.Far(1).Expect(Rig.Request)
         ' The last frame is cut short, so its numbers are not consecutive.
         P.Far(1).Write(Rig.Frame(3, 9, 500, 200) & ":78810000000000")
         P.Far(1).Expect(Rig.Request)
-        P.Far(1).Write(Rig.Frame(0, 1, 400, 180))
+        P.Far(1).Write(Rig.Frame(4, 5, 400, 180))
         Dim lines() As String = Split(P.Report(), vbCrLf)
         Assert.Equal("3C" & vbTab & "3" & vbTab & "9" & vbTab & "50.0" & vbTab & "20.0" & vbTab & "1" & vbTab & "2" & vbTab & "30.1" & vbTab & "1008.0" & vbTab & "20.0", lines(1))
         Assert.StartsWith("FFFF" & vbTab & "FFFF" & vbTab & "FFFF" & vbTab & "6553.5" & vbTab & "6553.5" & vbTab & "65535" & vbTab & "65535" & vbTab, lines(2))
+        ' A row after the failed one is kept, with no lines for missing numbers.
+        Assert.StartsWith("3C" & vbTab & "4" & vbTab & "5" & vbTab & "40.0", lines(3))
+        Assert.StartsWith(vbTab & vbTab, lines(4))
     End Sub
 
     <Fact>
@@ -65,11 +73,13 @@ Public Class RuleTests
     Public Sub F0_KeepsATrailingPartialFrameForTheNextTick()
         P.Connect(1)
         Dim second As String = Rig.Frame(&H3C, &H3D, 612, 202)
-        P.Far(1).Write(Rig.Frame(&H3A, &H3B, 587, 201) & second.Substring(0, 40))
+        ' Cut before the checksum, so the buffer ends at or within the last field.
+        P.Far(1).Write(Rig.Frame(&H3A, &H3B, 587, 201) & second.Substring(0, 88))
         Rig.WaitFor(Function() P.Text("txtDataReceived").Contains("測定No=3B"))
         Threading.Thread.Sleep(100)
-        P.Far(1).Write(second.Substring(40))
+        P.Far(1).Write(second.Substring(88))
         Rig.WaitFor(Function() P.Text("txtDataReceived").Contains("測定No=3D" & vbCrLf & "湿度(%)=61.2"))
+        Assert.Contains("気圧(hPa)=1008.0" & vbCrLf & "温度2(℃)=20.0", Split(P.Text("txtDataReceived"), "測定No=3D").Last())
         ' The first frame is shown once only.
         Assert.Single(Split(P.Text("txtDataReceived"), "湿度(%)=58.7").Skip(1))
     End Sub
