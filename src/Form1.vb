@@ -509,7 +509,14 @@ Public Class Form1
     ''' text accumulate. Clearing the box limits the next parse to new replies.
     ''' </summary>
     Public Sub NexF4_1()
-        SerialPort1.Write(ID)
+        Try
+            SerialPort1.Write(ID)
+        Catch ex As Exception
+            ' The port was closed during the run, so the run ends.
+            btnClose_Click(Me, EventArgs.Empty)
+            GM = 0
+            Exit Sub
+        End Try
         f4Time = 0
         f4Time_F = True
         txtDataReceived.Text = ""

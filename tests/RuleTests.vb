@@ -59,6 +59,19 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub Collection_PortClosedDuringTheRun_EndsTheRun()
+        P.Connect(1)
+        P.Click("ButtonF5_1")
+        P.Far(1).Expect(Rig.Request)
+        P.Click("btnClose")
+        ' The window ends and the request fails; the program goes on, back in F0.
+        Rig.WaitFor(Function() P.Text("txtDataReceived").Contains("END!!"))
+        P.Connect(1)
+        P.Far(1).Write(Rig.Frame(&H4A, &H4B, 500, 200))
+        Rig.WaitFor(Function() P.Text("txtDataReceived").Contains("測定No=4B"))
+    End Sub
+
+    <Fact>
     Public Sub F7_ConvertsAndAddsLinesForMissingNumbers()
         ' Raw light 416, pressure 00 50 3F, temperature 2 E0 01 (positive).
         Dim lines() As String = P.Collect("ButtonF7_1", Rig.Frame(0, 9, 500, 200) & Rig.Frame(1, 9, 510, 210, "0001000201A000503FE001") &
