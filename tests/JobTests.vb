@@ -118,20 +118,10 @@ Public Class JobTests
     End Sub
 
     ''' <summary>
-    ''' Starts a collection on port 1 for the code 14 in TextBox2, answers its request with the
-    ''' frames and returns the lines of the report, for collections of three rows.
+    ''' Rig.Collect for the code 14 in TextBox2, for collections of three rows.
     ''' </summary>
     Private Function Collect(ByVal button As String, ByVal frames As String) As String()
-        P.Connect(1)
-        P.SetText("TextBox2", "14")
-        Try
-            P.Click(button)
-            P.Far(1).Expect(":7880010001BB14CCCCDDDDEEEE09" & vbCrLf)
-        Finally
-            P.SetText("TextBox2", "01")
-        End Try
-        P.Far(1).Write(frames)
-        Dim lines() As String = Split(P.Report(), vbCrLf)
+        Dim lines() As String = P.Collect(button, frames, "14", ":7880010001BB14CCCCDDDDEEEE09" & vbCrLf)
         ' The raw text received follows the table after two tabs.
         Assert.StartsWith(vbTab & vbTab & ":7881", lines(4))
         Return lines

@@ -123,13 +123,19 @@ Public Class Rig
     End Function
 
     ''' <summary>
-    ''' Starts a collection on port 1, answers its request with the frames and returns the lines of
-    ''' the report.
+    ''' Starts a collection on port 1 for the code in TextBox2, answers its request with the frames
+    ''' and returns the lines of the report. TextBox2 goes back to "01" after the request.
     ''' </summary>
-    Public Function Collect(ByVal button As String, ByVal frames As String) As String()
+    Public Function Collect(ByVal button As String, ByVal frames As String,
+                            Optional ByVal code As String = "01", Optional ByVal request As String = Request) As String()
         Connect(1)
-        Click(button)
-        Far(1).Expect(Request)
+        SetText("TextBox2", code)
+        Try
+            Click(button)
+            Far(1).Expect(request)
+        Finally
+            SetText("TextBox2", "01")
+        End Try
         Far(1).Write(frames)
         Return Split(Report(), vbCrLf)
     End Function
