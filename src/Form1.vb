@@ -1056,7 +1056,7 @@ Public Class Form1
         End If
     End Sub
     ''' <summary>
-    ''' Builds ID, the request frame sent by the F5-F7 buttons and by every retry in NexF4_1: ':',
+    ''' Builds ID, the request frame sent by the F4-F7 buttons and by every retry in NexF4_1: ':',
     ''' header with the TextBox2 code, checksum, CRLF.
     ''' </summary>
     Public Sub SetID()
@@ -1074,7 +1074,7 @@ Public Class Form1
         Next
         ' Two's-complement checksum: all bytes plus this one sum to 0 mod 256. With TextBox2 at
         ' "01" the bytes 78 80 01 00 01 BB 01 CC CC DD DD EE EE sum to 1764, which is E4 mod 256.
-        ' So LBCC = 256 - 228 = 28 = 1C, the same frame ButtonF4_1 sends as a literal.
+        ' So LBCC = 256 - 228 = 28 = 1C.
         LBCC = (256 - (LBCC8 And &HFF)) And &HFF
         ' Each nibble goes through Hex on its own so the checksum is always two digits. Hex(LBCC)
         ' would give one digit for values below &H10.
