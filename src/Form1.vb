@@ -925,18 +925,16 @@ Public Class Form1
                     End If
                 Next
                 '  ---- 印字   ----------------------------------------------------
-                Dim TI As Double
+                Dim HUM As Double
                 Dim TE As Double
-                Dim HE As Double
                 Dim PRE As Double
+                Dim TE2 As Double
                 Dim LIGHT As Double
                 For k = 0 To i3
-                    TI = RCData2(k, 3) / 10
+                    HUM = RCData2(k, 3) / 10
                     TE = RCData2(k, 4) / 10
-                    ' HE holds pressure (column 8) and PRE the second temperature (column 9). TI
-                    ' is humidity and TE temperature 1, in the header order.
-                    HE = RCData2(k, 8) / 10
-                    PRE = RCData2(k, 9) / 10
+                    PRE = RCData2(k, 8) / 10
+                    TE2 = RCData2(k, 9) / 10
                     ' Raw 833 gives 3332 / 833 = 4, LIGHT = 6600, and 4050818 * 6600^-1.342773 is
                     ' about 30 lux. Raw 1666 gives LIGHT 0 and infinite lux. Above 1666, the 65535
                     ' marker included, LIGHT is negative and Math.Pow returns NaN. Raw 0 gives
@@ -958,13 +956,13 @@ Public Class Form1
                         & Hex(RCData2(k, 0)) & vbTab _
                         & Hex(RCData2(k, 1)) & vbTab _
                         & Hex(RCData2(k, 2)) & vbTab _
-                        & TI.ToString(".0") & vbTab _
+                        & HUM.ToString(".0") & vbTab _
                         & TE.ToString(".0") & vbTab _
                         & RCData2(k, 5).ToString & vbTab _
                         & RCData2(k, 6).ToString & vbTab _
                         & AI_V.ToString(".0") & vbTab _
-                        & HE.ToString(".0") & vbTab _
-                        & PRE.ToString(".0") & vbCrLf
+                        & PRE.ToString(".0") & vbTab _
+                        & TE2.ToString(".0") & vbCrLf
                 Next
                 OutText = OutText & vbTab & vbTab & OutText_D
                 If SaveFileDialog1.ShowDialog() = DialogResult.OK Then
@@ -981,10 +979,10 @@ Public Class Form1
         Dim k As Long
         Dim sdbyte(5) As Byte
         Dim ff As Integer = 0
-        Dim TI As Double
+        Dim HUM As Double
         Dim TE As Double
-        Dim HE As Double
         Dim PRE As Double
+        Dim TE2 As Double
         Dim LIGHT As Double
         Dim InText As String
         ' Runs every tick while GM is not 4 to 7 and parses the whole buffer each time. NowStrData
@@ -1035,22 +1033,20 @@ Public Class Form1
         '---
         If ff = 1 Then
             For k = 0 To ii - 1
-                ' TI is humidity, TE temperature 1, HE pressure and PRE temperature 2, as the
-                ' labels show.
-                TI = RCData(k, 3) / 10
+                HUM = RCData(k, 3) / 10
                 TE = RCData(k, 4) / 10
-                HE = RCData(k, 8) / 10
-                PRE = RCData(k, 9) / 10
+                PRE = RCData(k, 8) / 10
+                TE2 = RCData(k, 9) / 10
                 LIGHT = (3332 / RCData(k, 7) - 2) * 3300
                 Dim AI_V As Double = 4050818.0 * Math.Pow(LIGHT, -1.342773) '(Lux)
                 txtDataReceived.AppendText("測定No=" & Hex(RCData(k, 2)) & vbCrLf)
-                txtDataReceived.AppendText("湿度(%)=" & TI.ToString(".0") & vbCrLf)
+                txtDataReceived.AppendText("湿度(%)=" & HUM.ToString(".0") & vbCrLf)
                 txtDataReceived.AppendText("温度1(℃)=" & TE.ToString(".0") & vbCrLf)
                 txtDataReceived.AppendText("風力=" & RCData(k, 5).ToString & vbCrLf)
                 txtDataReceived.AppendText("雨量=" & RCData(k, 6).ToString & vbCrLf)
                 txtDataReceived.AppendText("照度(Lux)=" & AI_V.ToString(".0") & vbCrLf)
-                txtDataReceived.AppendText("気圧(hPa)=" & HE.ToString(".0") & vbCrLf)
-                txtDataReceived.AppendText("温度2(℃)=" & PRE.ToString(".0") & vbCrLf)
+                txtDataReceived.AppendText("気圧(hPa)=" & PRE.ToString(".0") & vbCrLf)
+                txtDataReceived.AppendText("温度2(℃)=" & TE2.ToString(".0") & vbCrLf)
             Next
 
         End If
