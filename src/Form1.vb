@@ -5,7 +5,7 @@ Public Class Form1
     Dim OutText As String = ""
     Dim RCData(6000, 10) As Integer
     Dim RCData2(3000, 10) As Integer
-    Dim ii As Integer
+    Dim RCCount As Integer
     Dim GM As Integer = 0
     Dim Nold As Integer
     Dim Nnew As Integer
@@ -372,7 +372,7 @@ Public Class Form1
         txtDataReceived.Text = ""
         OutText = OutText & "周期(16進)" & vbTab & "NoOld(16進)" & vbTab & "NoNew(16進)" & vbTab & "湿度(x0.1%)" & vbTab & "温度(0.1℃)" & vbCrLf
         OutText_D = ""
-        ii = 0
+        RCCount = 0
         ' From here Timer1 runs F4 instead of F0, and DataReceived stops buffering into
         ' NowStrData.
         GM = 4
@@ -410,34 +410,34 @@ Public Class Form1
                     Try
                         ' Fields are four hex digits at fixed offsets from the ':' of the marker.
                         ' A frame cut short reads fewer digits or throws.
-                        RCData(ii, 0) = CInt("&H" & Mid(InText, CInt(k + 47), 4)) '周期(16進)
-                        RCData(ii, 1) = CInt("&H" & Mid(InText, CInt(k + 51), 4)) 'No_old(16進)
-                        RCData(ii, 2) = CInt("&H" & Mid(InText, CInt(k + 55), 4)) 'No(16進)
-                        RCData(ii, 3) = CInt("&H" & Mid(InText, CInt(k + 59), 4)) '湿度(x0.1%)
-                        RCData(ii, 4) = CInt("&H" & Mid(InText, CInt(k + 63), 4)) '温度(0.1℃)
-                        ii = ii + 1
+                        RCData(RCCount, 0) = CInt("&H" & Mid(InText, CInt(k + 47), 4)) '周期(16進)
+                        RCData(RCCount, 1) = CInt("&H" & Mid(InText, CInt(k + 51), 4)) 'No_old(16進)
+                        RCData(RCCount, 2) = CInt("&H" & Mid(InText, CInt(k + 55), 4)) 'No(16進)
+                        RCData(RCCount, 3) = CInt("&H" & Mid(InText, CInt(k + 59), 4)) '湿度(x0.1%)
+                        RCData(RCCount, 4) = CInt("&H" & Mid(InText, CInt(k + 63), 4)) '温度(0.1℃)
+                        RCCount = RCCount + 1
                     Catch ex As Exception
                         ' A failed frame still takes a row, with 65535 in every column.
-                        RCData(ii, 0) = 65535 '周期(16進)
-                        RCData(ii, 1) = 65535 'No_old(16進)
-                        RCData(ii, 2) = 65535 'No(16進)
-                        RCData(ii, 3) = 65535 '湿度(x0.1%)
-                        RCData(ii, 4) = 65535 '温度(0.1℃)
-                        ii = ii + 1
+                        RCData(RCCount, 0) = 65535 '周期(16進)
+                        RCData(RCCount, 1) = 65535 'No_old(16進)
+                        RCData(RCCount, 2) = 65535 'No(16進)
+                        RCData(RCCount, 3) = 65535 '湿度(x0.1%)
+                        RCData(RCCount, 4) = 65535 '温度(0.1℃)
+                        RCCount = RCCount + 1
                     End Try
                 End If
             Next
             ' Until a window of the run has yielded a frame, the request is sent again. RCData has
             ' 6001 rows for all windows of one run.
-            If ii = 0 Then
+            If RCCount = 0 Then
                 Call NexF4_1()
                 Exit Sub
             End If
-            Nold = RCData(ii - 1, 1) 'No range=0~65536 /Int16
-            Nnew = RCData(ii - 1, 2)
+            Nold = RCData(RCCount - 1, 1) 'No range=0~65536 /Int16
+            Nnew = RCData(RCCount - 1, 2)
             Dim i4 As Integer
-            Dim i3 As Integer = 0
-            Dim iii As Integer = 1
+            Dim lastRow2 As Integer = 0
+            Dim firstRow As Integer = 1
             ' The run finishes only when the last frame's old and new numbers are consecutive.
             ' Otherwise NexF4_1 requests again, and the next window's rows are appended after
             ' these.
@@ -452,38 +452,38 @@ Public Class Form1
                     For i4 = 0 To 4
                         RCData2(0, i4) = RCData(1, i4)
                     Next
-                    iii = 2
+                    firstRow = 2
                 End If
                 ' Rows whose old number equals the current output row are duplicates, and per
                 ' measurement column the closer value is kept. A higher old number, or any after a
                 ' failed row, opens a new row. A lower one is dropped.
-                For k = iii To ii - 1
-                    If RCData(k, 1) = RCData2(i3, 1) Then
+                For k = firstRow To RCCount - 1
+                    If RCData(k, 1) = RCData2(lastRow2, 1) Then
                         '***********************************************
-                        If i3 = 0 Then '最初は校正値とサンプルに一番近い（差が少ない）データを採用
+                        If lastRow2 = 0 Then '最初は校正値とサンプルに一番近い（差が少ない）データを採用
                             For i4 = 3 To 4
-                                If (Math.Abs(RCData(k, i4) - ST(i4 - 3))) < Math.Abs(RCData2(i3, i4) - ST(i4 - 3)) Then
-                                    RCData2(i3, i4) = RCData(k, i4)
+                                If (Math.Abs(RCData(k, i4) - ST(i4 - 3))) < Math.Abs(RCData2(lastRow2, i4) - ST(i4 - 3)) Then
+                                    RCData2(lastRow2, i4) = RCData(k, i4)
                                 End If
                             Next
                         Else '2度目からは一つ前と今回の平均に一番近い（差が少ない）データを採用
                             For i4 = 3 To 4
-                                If Math.Abs(RCData(k, i4) - RCData2(i3 - 1, i4)) < Math.Abs(RCData2(i3, i4) - RCData2(i3 - 1, i4)) Then
-                                    RCData2(i3, i4) = RCData(k, i4)
+                                If Math.Abs(RCData(k, i4) - RCData2(lastRow2 - 1, i4)) < Math.Abs(RCData2(lastRow2, i4) - RCData2(lastRow2 - 1, i4)) Then
+                                    RCData2(lastRow2, i4) = RCData(k, i4)
                                 End If
                             Next
                         End If
                         '***********************************************
 
-                    ElseIf RCData(k, 1) > RCData2(i3, 1) Or RCData2(i3, 1) = 65535 Then '16進表示でNoがインクリメント
-                        i3 = i3 + 1
+                    ElseIf RCData(k, 1) > RCData2(lastRow2, 1) Or RCData2(lastRow2, 1) = 65535 Then '16進表示でNoがインクリメント
+                        lastRow2 = lastRow2 + 1
                         For i4 = 0 To 4
-                            RCData2(i3, i4) = RCData(k, i4)
+                            RCData2(lastRow2, i4) = RCData(k, i4)
                         Next
                     End If
                 Next
                 '  ---- 印字   ----------------------------------------------------
-                For k = 0 To i3
+                For k = 0 To lastRow2
                     OutText = OutText _
                         & Hex(RCData2(k, 0)) & vbTab _
                         & Hex(RCData2(k, 1)) & vbTab _
@@ -505,8 +505,8 @@ Public Class Form1
         End If
     End Sub
     ''' <summary>
-    ''' Starts another window of the same run. ii, RCData and OutText_D are kept, so rows and raw
-    ''' text accumulate. Clearing the box limits the next parse to new replies.
+    ''' Starts another window of the same run. RCCount, RCData and OutText_D are kept, so rows and
+    ''' raw text accumulate. Clearing the box limits the next parse to new replies.
     ''' </summary>
     Public Sub NexF4_1()
         Try
@@ -537,7 +537,7 @@ Public Class Form1
         OutText = OutText & "周期(16進)" & vbTab & "NoOld(16進)" & vbTab & "NoNew(16進)" & vbTab & "湿度(x0.1%)" _
         & vbTab & "温度(0.1℃)" & vbTab & "DI1-Count" & vbTab & "DI2-Count" & vbCrLf
         OutText_D = ""
-        ii = 0
+        RCCount = 0
         GM = 5
     End Sub
     Public Sub F5()
@@ -555,35 +555,35 @@ Public Class Form1
             For k = 1 To InText.Length - 5
                 If Mid(InText, CInt(k), 5) = ":7881" Then
                     Try
-                        RCData(ii, 0) = CInt("&H" & Mid(InText, CInt(k + 47), 4)) '周期(16進)
-                        RCData(ii, 1) = CInt("&H" & Mid(InText, CInt(k + 51), 4)) 'No_old(16進)
-                        RCData(ii, 2) = CInt("&H" & Mid(InText, CInt(k + 55), 4)) 'No(16進)
-                        RCData(ii, 3) = CInt("&H" & Mid(InText, CInt(k + 59), 4)) '湿度(x0.1%)
-                        RCData(ii, 4) = CInt("&H" & Mid(InText, CInt(k + 63), 4)) '温度(0.1℃)
-                        RCData(ii, 5) = CInt("&H" & Mid(InText, CInt(k + 67), 4)) 'DI1-Count
-                        RCData(ii, 6) = CInt("&H" & Mid(InText, CInt(k + 71), 4)) 'DI2-Count
-                        ii = ii + 1
+                        RCData(RCCount, 0) = CInt("&H" & Mid(InText, CInt(k + 47), 4)) '周期(16進)
+                        RCData(RCCount, 1) = CInt("&H" & Mid(InText, CInt(k + 51), 4)) 'No_old(16進)
+                        RCData(RCCount, 2) = CInt("&H" & Mid(InText, CInt(k + 55), 4)) 'No(16進)
+                        RCData(RCCount, 3) = CInt("&H" & Mid(InText, CInt(k + 59), 4)) '湿度(x0.1%)
+                        RCData(RCCount, 4) = CInt("&H" & Mid(InText, CInt(k + 63), 4)) '温度(0.1℃)
+                        RCData(RCCount, 5) = CInt("&H" & Mid(InText, CInt(k + 67), 4)) 'DI1-Count
+                        RCData(RCCount, 6) = CInt("&H" & Mid(InText, CInt(k + 71), 4)) 'DI2-Count
+                        RCCount = RCCount + 1
                     Catch ex As Exception
-                        RCData(ii, 0) = 65535 '周期(16進)
-                        RCData(ii, 1) = 65535 'No_old(16進)
-                        RCData(ii, 2) = 65535 'No(16進)
-                        RCData(ii, 3) = 65535 '湿度(x0.1%)
-                        RCData(ii, 4) = 65535 '温度(0.1℃)
-                        RCData(ii, 5) = 65535 'DI1-Count
-                        RCData(ii, 6) = 65535 'DI2-Count
-                        ii = ii + 1
+                        RCData(RCCount, 0) = 65535 '周期(16進)
+                        RCData(RCCount, 1) = 65535 'No_old(16進)
+                        RCData(RCCount, 2) = 65535 'No(16進)
+                        RCData(RCCount, 3) = 65535 '湿度(x0.1%)
+                        RCData(RCCount, 4) = 65535 '温度(0.1℃)
+                        RCData(RCCount, 5) = 65535 'DI1-Count
+                        RCData(RCCount, 6) = 65535 'DI2-Count
+                        RCCount = RCCount + 1
                     End Try
                 End If
             Next
-            If ii = 0 Then
+            If RCCount = 0 Then
                 Call NexF4_1()
                 Exit Sub
             End If
-            Nold = RCData(ii - 1, 1) 'No range=0~65536 /Int16
-            Nnew = RCData(ii - 1, 2)
+            Nold = RCData(RCCount - 1, 1) 'No range=0~65536 /Int16
+            Nnew = RCData(RCCount - 1, 2)
             Dim i4 As Integer
-            Dim i3 As Integer = 0
-            Dim iii As Integer = 1
+            Dim lastRow2 As Integer = 0
+            Dim firstRow As Integer = 1
             If Nold = Nnew - 1 Then
                 If RCData(0, 1) < 4095 And RCData(0, 2) < 4095 Then '0から407C 4096=1024x4
                     For i4 = 0 To 6
@@ -593,37 +593,37 @@ Public Class Form1
                     For i4 = 0 To 6
                         RCData2(0, i4) = RCData(1, i4)
                     Next
-                    iii = 2
+                    firstRow = 2
                 End If
-                For k = iii To ii - 1
-                    If RCData(k, 1) = RCData2(i3, 1) Then
+                For k = firstRow To RCCount - 1
+                    If RCData(k, 1) = RCData2(lastRow2, 1) Then
                         '***********************************************
-                        If i3 = 0 Then '最初は校正値とサンプルに一番近い（差が少ない）データを採用
+                        If lastRow2 = 0 Then '最初は校正値とサンプルに一番近い（差が少ない）データを採用
                             ' Columns 5 and 6, the DI counts, are referenced to ST(2) and ST(3),
                             ' both 0.
                             For i4 = 3 To 6
-                                If (Math.Abs(RCData(k, i4) - ST(i4 - 3))) < Math.Abs(RCData2(i3, i4) - ST(i4 - 3)) Then
-                                    RCData2(i3, i4) = RCData(k, i4)
+                                If (Math.Abs(RCData(k, i4) - ST(i4 - 3))) < Math.Abs(RCData2(lastRow2, i4) - ST(i4 - 3)) Then
+                                    RCData2(lastRow2, i4) = RCData(k, i4)
                                 End If
                             Next
                         Else '2度目からは一つ前と今回の平均に一番近い（差が少ない）データを採用
                             For i4 = 3 To 6
-                                If Math.Abs(RCData(k, i4) - RCData2(i3 - 1, i4)) < Math.Abs(RCData2(i3, i4) - RCData2(i3 - 1, i4)) Then
-                                    RCData2(i3, i4) = RCData(k, i4)
+                                If Math.Abs(RCData(k, i4) - RCData2(lastRow2 - 1, i4)) < Math.Abs(RCData2(lastRow2, i4) - RCData2(lastRow2 - 1, i4)) Then
+                                    RCData2(lastRow2, i4) = RCData(k, i4)
                                 End If
                             Next
                         End If
                         '***********************************************
 
-                    ElseIf RCData(k, 1) > RCData2(i3, 1) Or RCData2(i3, 1) = 65535 Then '16進表示でNoがインクリメント
-                        i3 = i3 + 1
+                    ElseIf RCData(k, 1) > RCData2(lastRow2, 1) Or RCData2(lastRow2, 1) = 65535 Then '16進表示でNoがインクリメント
+                        lastRow2 = lastRow2 + 1
                         For i4 = 0 To 6
-                            RCData2(i3, i4) = RCData(k, i4)
+                            RCData2(lastRow2, i4) = RCData(k, i4)
                         Next
                     End If
                 Next
                 '  ---- 印字   ----------------------------------------------------
-                For k = 0 To i3
+                For k = 0 To lastRow2
                     OutText = OutText _
                         & Hex(RCData2(k, 0)) & vbTab _
                         & Hex(RCData2(k, 1)) & vbTab _
@@ -667,7 +667,7 @@ Public Class Form1
         & "AI1-Value" _
         & vbCrLf
         OutText_D = ""
-        ii = 0
+        RCCount = 0
         GM = 6
     End Sub
     Public Sub F6()
@@ -685,37 +685,37 @@ Public Class Form1
             For k = 1 To InText.Length - 5
                 If Mid(InText, CInt(k), 5) = ":7881" Then
                     Try
-                        RCData(ii, 0) = CInt("&H" & Mid(InText, CInt(k + 47), 4)) '周期(16進)
-                        RCData(ii, 1) = CInt("&H" & Mid(InText, CInt(k + 51), 4)) 'No_old(16進)
-                        RCData(ii, 2) = CInt("&H" & Mid(InText, CInt(k + 55), 4)) 'No(16進)
-                        RCData(ii, 3) = CInt("&H" & Mid(InText, CInt(k + 59), 4)) '湿度(x0.1%)
-                        RCData(ii, 4) = CInt("&H" & Mid(InText, CInt(k + 63), 4)) '温度(0.1℃)
-                        RCData(ii, 5) = CInt("&H" & Mid(InText, CInt(k + 67), 4)) 'DI1-Count
-                        RCData(ii, 6) = CInt("&H" & Mid(InText, CInt(k + 71), 4)) 'DI2-Count
-                        RCData(ii, 7) = CInt("&H" & Mid(InText, CInt(k + 75), 4)) 'AI1-Value
-                        ii = ii + 1
+                        RCData(RCCount, 0) = CInt("&H" & Mid(InText, CInt(k + 47), 4)) '周期(16進)
+                        RCData(RCCount, 1) = CInt("&H" & Mid(InText, CInt(k + 51), 4)) 'No_old(16進)
+                        RCData(RCCount, 2) = CInt("&H" & Mid(InText, CInt(k + 55), 4)) 'No(16進)
+                        RCData(RCCount, 3) = CInt("&H" & Mid(InText, CInt(k + 59), 4)) '湿度(x0.1%)
+                        RCData(RCCount, 4) = CInt("&H" & Mid(InText, CInt(k + 63), 4)) '温度(0.1℃)
+                        RCData(RCCount, 5) = CInt("&H" & Mid(InText, CInt(k + 67), 4)) 'DI1-Count
+                        RCData(RCCount, 6) = CInt("&H" & Mid(InText, CInt(k + 71), 4)) 'DI2-Count
+                        RCData(RCCount, 7) = CInt("&H" & Mid(InText, CInt(k + 75), 4)) 'AI1-Value
+                        RCCount = RCCount + 1
                     Catch ex As Exception
-                        RCData(ii, 0) = 65535 '周期(16進)
-                        RCData(ii, 1) = 65535 'No_old(16進)
-                        RCData(ii, 2) = 65535 'No(16進)
-                        RCData(ii, 3) = 65535 '湿度(x0.1%)
-                        RCData(ii, 4) = 65535 '温度(0.1℃)
-                        RCData(ii, 5) = 65535 'DI1-Count
-                        RCData(ii, 6) = 65535 'DI2-Count
-                        RCData(ii, 7) = 65535 'AI1-Value
-                        ii = ii + 1
+                        RCData(RCCount, 0) = 65535 '周期(16進)
+                        RCData(RCCount, 1) = 65535 'No_old(16進)
+                        RCData(RCCount, 2) = 65535 'No(16進)
+                        RCData(RCCount, 3) = 65535 '湿度(x0.1%)
+                        RCData(RCCount, 4) = 65535 '温度(0.1℃)
+                        RCData(RCCount, 5) = 65535 'DI1-Count
+                        RCData(RCCount, 6) = 65535 'DI2-Count
+                        RCData(RCCount, 7) = 65535 'AI1-Value
+                        RCCount = RCCount + 1
                     End Try
                 End If
             Next
-            If ii = 0 Then
+            If RCCount = 0 Then
                 Call NexF4_1()
                 Exit Sub
             End If
-            Nold = RCData(ii - 1, 1) 'No range=0~65536 /Int16
-            Nnew = RCData(ii - 1, 2)
+            Nold = RCData(RCCount - 1, 1) 'No range=0~65536 /Int16
+            Nnew = RCData(RCCount - 1, 2)
             Dim i4 As Integer
-            Dim i3 As Integer = 0
-            Dim iii As Integer = 1
+            Dim lastRow2 As Integer = 0
+            Dim firstRow As Integer = 1
             If Nold = Nnew - 1 Then
                 If RCData(0, 1) < 4095 And RCData(0, 2) < 4095 Then '0から407C 4096=1024x4
                     For i4 = 0 To 7
@@ -725,36 +725,36 @@ Public Class Form1
                     For i4 = 0 To 7
                         RCData2(0, i4) = RCData(1, i4)
                     Next
-                    iii = 2
+                    firstRow = 2
                 End If
-                For k = iii To ii - 1
-                    If RCData(k, 1) = RCData2(i3, 1) Then
+                For k = firstRow To RCCount - 1
+                    If RCData(k, 1) = RCData2(lastRow2, 1) Then
                         '***********************************************
-                        If i3 = 0 Then '最初は校正値とサンプルに一番近い（差が少ない）データを採用
+                        If lastRow2 = 0 Then '最初は校正値とサンプルに一番近い（差が少ない）データを採用
                             ' AI1 in column 7 is referenced to ST(4) = 500.
                             For i4 = 3 To 7
-                                If (Math.Abs(RCData(k, i4) - ST(i4 - 3))) < Math.Abs(RCData2(i3, i4) - ST(i4 - 3)) Then
-                                    RCData2(i3, i4) = RCData(k, i4)
+                                If (Math.Abs(RCData(k, i4) - ST(i4 - 3))) < Math.Abs(RCData2(lastRow2, i4) - ST(i4 - 3)) Then
+                                    RCData2(lastRow2, i4) = RCData(k, i4)
                                 End If
                             Next
                         Else '2度目からは一つ前と今回の平均に一番近い（差が少ない）データを採用
                             For i4 = 3 To 7
-                                If Math.Abs(RCData(k, i4) - RCData2(i3 - 1, i4)) < Math.Abs(RCData2(i3, i4) - RCData2(i3 - 1, i4)) Then
-                                    RCData2(i3, i4) = RCData(k, i4)
+                                If Math.Abs(RCData(k, i4) - RCData2(lastRow2 - 1, i4)) < Math.Abs(RCData2(lastRow2, i4) - RCData2(lastRow2 - 1, i4)) Then
+                                    RCData2(lastRow2, i4) = RCData(k, i4)
                                 End If
                             Next
                         End If
                         '***********************************************
 
-                    ElseIf RCData(k, 1) > RCData2(i3, 1) Or RCData2(i3, 1) = 65535 Then '16進表示でNoがインクリメント
-                        i3 = i3 + 1
+                    ElseIf RCData(k, 1) > RCData2(lastRow2, 1) Or RCData2(lastRow2, 1) = 65535 Then '16進表示でNoがインクリメント
+                        lastRow2 = lastRow2 + 1
                         For i4 = 0 To 7
-                            RCData2(i3, i4) = RCData(k, i4)
+                            RCData2(lastRow2, i4) = RCData(k, i4)
                         Next
                     End If
                 Next
                 '  ---- 印字   ----------------------------------------------------
-                For k = 0 To i3
+                For k = 0 To lastRow2
                     OutText = OutText _
                         & Hex(RCData2(k, 0)) & vbTab _
                         & Hex(RCData2(k, 1)) & vbTab _
@@ -815,7 +815,7 @@ Public Class Form1
         & "温度(℃)" _
         & vbCrLf
         OutText_D = ""
-        ii = 0
+        RCCount = 0
         GM = 7
     End Sub
     Public Sub F7()
@@ -834,14 +834,14 @@ Public Class Form1
             For k = 1 To InText.Length - 5
                 If Mid(InText, CInt(k), 5) = ":7881" Then
                     Try
-                        RCData(ii, 0) = CInt("&H" & Mid(InText, CInt(k + 47), 4)) '周期(16進)
-                        RCData(ii, 1) = CInt("&H" & Mid(InText, CInt(k + 51), 4)) 'No_old(16進)
-                        RCData(ii, 2) = CInt("&H" & Mid(InText, CInt(k + 55), 4)) 'No(16進)
-                        RCData(ii, 3) = CInt("&H" & Mid(InText, CInt(k + 59), 4)) '湿度1(x0.1%)
-                        RCData(ii, 4) = CInt("&H" & Mid(InText, CInt(k + 63), 4)) '温度1(0.1℃)
-                        RCData(ii, 5) = CInt("&H" & Mid(InText, CInt(k + 67), 4)) '風力
-                        RCData(ii, 6) = CInt("&H" & Mid(InText, CInt(k + 71), 4)) '雨量
-                        RCData(ii, 7) = CInt("&H" & Mid(InText, CInt(k + 75), 4)) '照度(V)
+                        RCData(RCCount, 0) = CInt("&H" & Mid(InText, CInt(k + 47), 4)) '周期(16進)
+                        RCData(RCCount, 1) = CInt("&H" & Mid(InText, CInt(k + 51), 4)) 'No_old(16進)
+                        RCData(RCCount, 2) = CInt("&H" & Mid(InText, CInt(k + 55), 4)) 'No(16進)
+                        RCData(RCCount, 3) = CInt("&H" & Mid(InText, CInt(k + 59), 4)) '湿度1(x0.1%)
+                        RCData(RCCount, 4) = CInt("&H" & Mid(InText, CInt(k + 63), 4)) '温度1(0.1℃)
+                        RCData(RCCount, 5) = CInt("&H" & Mid(InText, CInt(k + 67), 4)) '風力
+                        RCData(RCCount, 6) = CInt("&H" & Mid(InText, CInt(k + 71), 4)) '雨量
+                        RCData(RCCount, 7) = CInt("&H" & Mid(InText, CInt(k + 75), 4)) '照度(V)
 
                         sdbyte(0) = CByte("&H" & Mid(InText, CInt(k + 79), 2)) '気圧(20bit)
                         sdbyte(1) = CByte("&H" & Mid(InText, CInt(k + 81), 2))
@@ -851,41 +851,41 @@ Public Class Form1
                         ' Three bytes, low byte first; raw / 4096 is hPa and the factor 10 stores
                         ' tenths. Bytes 00 00 3F give &H3F0000 = 4128768, / 4096 = 1008, stored as
                         ' 10080 and printed as 1008.0. CInt rounds halves to even.
-                        RCData(ii, 8) = CInt((sdbyte(2) * 256 * 256 + sdbyte(1) * 256 + sdbyte(0)) * 10 / 4096) '気圧(hPa)
+                        RCData(RCCount, 8) = CInt((sdbyte(2) * 256 * 256 + sdbyte(1) * 256 + sdbyte(0)) * 10 / 4096) '気圧(hPa)
                         Dim wT As Integer = CInt(sdbyte(4) * 256 + sdbyte(3))
                         ' wT is a signed 16-bit value, low byte first, stored in tenths as 425 +
                         ' wT / 48. Bytes D0 D5 give &HD5D0 = 54736, that is -10800, and 425 - 225
                         ' = 200, printed as 20.0.
                         If wT >= 32768 Then
-                            RCData(ii, 9) = CInt(425 + (wT - 65536) / 48)
+                            RCData(RCCount, 9) = CInt(425 + (wT - 65536) / 48)
                         Else
-                            RCData(ii, 9) = CInt(425 + wT / 48)
+                            RCData(RCCount, 9) = CInt(425 + wT / 48)
                         End If ' 温度2
-                        ii = ii + 1
+                        RCCount = RCCount + 1
                     Catch ex As Exception
                         ' Only columns 0 to 7 are filled here; columns 8 and 9 of this row keep
                         ' what they held.
-                        RCData(ii, 0) = 65535 '周期(16進)
-                        RCData(ii, 1) = 65535 'No_old(16進)
-                        RCData(ii, 2) = 65535 'No(16進)
-                        RCData(ii, 3) = 65535 '湿度(x0.1%)
-                        RCData(ii, 4) = 65535 '温度(0.1℃)
-                        RCData(ii, 5) = 65535 'DI1-Count
-                        RCData(ii, 6) = 65535 'DI2-Count
-                        RCData(ii, 7) = 65535 'AI1-Value
-                        ii = ii + 1
+                        RCData(RCCount, 0) = 65535 '周期(16進)
+                        RCData(RCCount, 1) = 65535 'No_old(16進)
+                        RCData(RCCount, 2) = 65535 'No(16進)
+                        RCData(RCCount, 3) = 65535 '湿度(x0.1%)
+                        RCData(RCCount, 4) = 65535 '温度(0.1℃)
+                        RCData(RCCount, 5) = 65535 'DI1-Count
+                        RCData(RCCount, 6) = 65535 'DI2-Count
+                        RCData(RCCount, 7) = 65535 'AI1-Value
+                        RCCount = RCCount + 1
                     End Try
                 End If
             Next
-            If ii = 0 Then
+            If RCCount = 0 Then
                 Call NexF4_1()
                 Exit Sub
             End If
-            Nold = RCData(ii - 1, 1) 'No range=0~65536 /Int16
-            Nnew = RCData(ii - 1, 2)
+            Nold = RCData(RCCount - 1, 1) 'No range=0~65536 /Int16
+            Nnew = RCData(RCCount - 1, 2)
             Dim i4 As Integer
-            Dim i3 As Integer = 0
-            Dim iii As Integer = 1
+            Dim lastRow2 As Integer = 0
+            Dim firstRow As Integer = 1
             If Nold = Nnew - 1 Then
                 If RCData(0, 1) < 4095 And RCData(0, 2) < 4095 Then '0から407C 4096=1024x4
                     For i4 = 0 To 9
@@ -895,32 +895,32 @@ Public Class Form1
                     For i4 = 0 To 9
                         RCData2(0, i4) = RCData(1, i4)
                     Next
-                    iii = 2
+                    firstRow = 2
                 End If
-                For k = iii To ii - 1
-                    If RCData(k, 1) = RCData2(i3, 1) Then
+                For k = firstRow To RCCount - 1
+                    If RCData(k, 1) = RCData2(lastRow2, 1) Then
                         '***********************************************
-                        If i3 = 0 Then '最初は校正値とサンプルに一番近い（差が少ない）データを採用
+                        If lastRow2 = 0 Then '最初は校正値とサンプルに一番近い（差が少ない）データを採用
                             For i4 = 3 To 9
-                                If (Math.Abs(RCData(k, i4) - ST(i4 - 3))) < Math.Abs(RCData2(i3, i4) - ST(i4 - 3)) Then
-                                    RCData2(i3, i4) = RCData(k, i4)
+                                If (Math.Abs(RCData(k, i4) - ST(i4 - 3))) < Math.Abs(RCData2(lastRow2, i4) - ST(i4 - 3)) Then
+                                    RCData2(lastRow2, i4) = RCData(k, i4)
                                 End If
                             Next
                         Else '2度目からは一つ前と今回の平均に一番近い（差が少ない）データを採用
                             For i4 = 3 To 9
-                                If Math.Abs(RCData(k, i4) - RCData2(i3 - 1, i4)) < Math.Abs(RCData2(i3, i4) - RCData2(i3 - 1, i4)) Then
-                                    RCData2(i3, i4) = RCData(k, i4)
+                                If Math.Abs(RCData(k, i4) - RCData2(lastRow2 - 1, i4)) < Math.Abs(RCData2(lastRow2, i4) - RCData2(lastRow2 - 1, i4)) Then
+                                    RCData2(lastRow2, i4) = RCData(k, i4)
                                 End If
                             Next
                         End If
                         '***********************************************
 
-                    ElseIf RCData(k, 1) > RCData2(i3, 1) Or RCData(k, 1) = 0 Or RCData2(i3, 1) = 65535 Then '16進表示でNoがインクリメント
+                    ElseIf RCData(k, 1) > RCData2(lastRow2, 1) Or RCData(k, 1) = 0 Or RCData2(lastRow2, 1) = 65535 Then '16進表示でNoがインクリメント
                         ' Also reached when the old number is 0, unlike F4-F6, so a counter
                         ' restarting at 0 opens a new row.
-                        i3 = i3 + 1
+                        lastRow2 = lastRow2 + 1
                         For i4 = 0 To 9
-                            RCData2(i3, i4) = RCData(k, i4)
+                            RCData2(lastRow2, i4) = RCData(k, i4)
                         Next
                     End If
                 Next
@@ -930,7 +930,7 @@ Public Class Form1
                 Dim PRE As Double
                 Dim TE2 As Double
                 Dim LIGHT As Double
-                For k = 0 To i3
+                For k = 0 To lastRow2
                     HUM = RCData2(k, 3) / 10
                     TE = RCData2(k, 4) / 10
                     PRE = RCData2(k, 8) / 10
@@ -978,7 +978,7 @@ Public Class Form1
     Public Sub F0()
         Dim k As Long
         Dim sdbyte(5) As Byte
-        Dim ff As Integer = 0
+        Dim found As Integer = 0
         Dim HUM As Double
         Dim TE As Double
         Dim PRE As Double
@@ -988,39 +988,39 @@ Public Class Form1
         ' Runs every tick while GM is not 4 to 7 and parses the whole buffer each time. NowStrData
         ' only grows while GM = 0.
         InText = String.Copy(NowStrData)
-        ii = 0
-        Dim jj As Integer = 0
+        RCCount = 0
+        Dim parsedLength As Integer = 0
         ' Only a frame that reaches one past its last field is parsed, so a trailing partial
         ' frame waits for the next tick.
         For k = 1 To InText.Length - 89
             If Mid(InText, CInt(k), 5) = ":7881" Then
                 Try
-                    RCData(ii, 0) = CInt("&H" & Mid(InText, CInt(k + 47), 4)) '周期(16進)
-                    RCData(ii, 1) = CInt("&H" & Mid(InText, CInt(k + 51), 4)) 'No_old(16進)
-                    RCData(ii, 2) = CInt("&H" & Mid(InText, CInt(k + 55), 4)) 'No(16進)
-                    RCData(ii, 3) = CInt("&H" & Mid(InText, CInt(k + 59), 4)) '湿度1(x0.1%)
-                    RCData(ii, 4) = CInt("&H" & Mid(InText, CInt(k + 63), 4)) '温度1(0.1℃)
-                    RCData(ii, 5) = CInt("&H" & Mid(InText, CInt(k + 67), 4)) '風力
-                    RCData(ii, 6) = CInt("&H" & Mid(InText, CInt(k + 71), 4)) '雨量
-                    RCData(ii, 7) = CInt("&H" & Mid(InText, CInt(k + 75), 4)) '照度(V)
+                    RCData(RCCount, 0) = CInt("&H" & Mid(InText, CInt(k + 47), 4)) '周期(16進)
+                    RCData(RCCount, 1) = CInt("&H" & Mid(InText, CInt(k + 51), 4)) 'No_old(16進)
+                    RCData(RCCount, 2) = CInt("&H" & Mid(InText, CInt(k + 55), 4)) 'No(16進)
+                    RCData(RCCount, 3) = CInt("&H" & Mid(InText, CInt(k + 59), 4)) '湿度1(x0.1%)
+                    RCData(RCCount, 4) = CInt("&H" & Mid(InText, CInt(k + 63), 4)) '温度1(0.1℃)
+                    RCData(RCCount, 5) = CInt("&H" & Mid(InText, CInt(k + 67), 4)) '風力
+                    RCData(RCCount, 6) = CInt("&H" & Mid(InText, CInt(k + 71), 4)) '雨量
+                    RCData(RCCount, 7) = CInt("&H" & Mid(InText, CInt(k + 75), 4)) '照度(V)
                     sdbyte(0) = CByte("&H" & Mid(InText, CInt(k + 79), 2)) '気圧(20bit)
                     sdbyte(1) = CByte("&H" & Mid(InText, CInt(k + 81), 2))
                     sdbyte(2) = CByte("&H" & Mid(InText, CInt(k + 83), 2))
                     sdbyte(3) = CByte("&H" & Mid(InText, CInt(k + 85), 2)) '温度2(16bit)
                     sdbyte(4) = CByte("&H" & Mid(InText, CInt(k + 87), 2))
-                    RCData(ii, 8) = CInt((sdbyte(2) * 256 * 256 + sdbyte(1) * 256 + sdbyte(0)) * 10 / 4096) '気圧(hPa)
+                    RCData(RCCount, 8) = CInt((sdbyte(2) * 256 * 256 + sdbyte(1) * 256 + sdbyte(0)) * 10 / 4096) '気圧(hPa)
                     Dim wT As Integer = CInt(sdbyte(4) * 256 + sdbyte(3))
                     If wT >= 32768 Then
-                        RCData(ii, 9) = CInt(425 + (wT - 65536) / 48)
+                        RCData(RCCount, 9) = CInt(425 + (wT - 65536) / 48)
                     Else
-                        RCData(ii, 9) = CInt(425 + wT / 48) '温度2
+                        RCData(RCCount, 9) = CInt(425 + wT / 48) '温度2
                     End If
-                    ii = ii + 1
-                    ff = 1
-                    ' Remove(0, jj) below drops the first k + 89 characters, one past the last
-                    ' field of the last good frame. With no good frame jj stays 0 and nothing is
-                    ' removed.
-                    jj = CInt(k + 89)
+                    RCCount = RCCount + 1
+                    found = 1
+                    ' Remove(0, parsedLength) below drops the first k + 89 characters, one past the
+                    ' last field of the last good frame. With no good frame parsedLength stays 0 and
+                    ' nothing is removed.
+                    parsedLength = CInt(k + 89)
                 Catch ex As Exception
                     ' A failed frame takes no row, so nothing stale is shown for it.
                 End Try
@@ -1028,11 +1028,11 @@ Public Class Form1
             End If
         Next
         SyncLock NowStrLock
-            NowStrData = NowStrData.Remove(0, jj)
+            NowStrData = NowStrData.Remove(0, parsedLength)
         End SyncLock
         '---
-        If ff = 1 Then
-            For k = 0 To ii - 1
+        If found = 1 Then
+            For k = 0 To RCCount - 1
                 HUM = RCData(k, 3) / 10
                 TE = RCData(k, 4) / 10
                 PRE = RCData(k, 8) / 10
