@@ -273,7 +273,7 @@ Public Class Form1
 
 
     Private Sub ButtonF2_1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonF2_1.Click
-        Dim InByte(256) As Byte
+        Dim InByte() As Byte
         Dim k As Integer
         ' Code page 932 is Shift_JIS.
         InByte = System.Text.Encoding.GetEncoding(932).GetBytes(txtData.Text)
@@ -294,7 +294,7 @@ Public Class Form1
 
     End Sub
     Private Sub ButtonF2_2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonF2_2.Click
-        Dim InByte(256) As Byte
+        Dim InByte() As Byte
         Dim k As Integer
         InByte = System.Text.Encoding.GetEncoding(932).GetBytes(txtData2.Text)
         Dim K_Cd As String = ""
@@ -333,7 +333,6 @@ Public Class Form1
     Private Sub ButtonF3_1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonF3_1.Click
         Dim i As Object
         Dim LBCC, LBCC0, LBCC1 As Byte
-        Dim InByte(256) As Byte
         Dim OutText As String
         ' This local OutText hides the field, so a report being built by F4-F7 is untouched.
         OutText = "7880" & "01" & txtData.Text
@@ -400,9 +399,9 @@ Public Class Form1
             OutText_D = OutText_D + txtDataReceived.Text
             f4Time = 0
             Dim InText As String
-            ' The window parses the text box itself, so replies must stay in it. The copy is taken
+            ' The window parses the text box itself, so replies must stay in it. The text is read
             ' before END!! is appended, so that text is never parsed.
-            InText = String.Copy(txtDataReceived.Text)
+            InText = txtDataReceived.Text
             txtDataReceived.AppendText("END!!" & vbCrLf)
             f4Time_F = False
             For k = 1 To InText.Length - 5
@@ -549,7 +548,7 @@ Public Class Form1
             OutText_D = OutText_D + txtDataReceived.Text
             f4Time = 0
             Dim InText As String
-            InText = String.Copy(txtDataReceived.Text)
+            InText = txtDataReceived.Text
             txtDataReceived.AppendText("END!!" & vbCrLf)
             f4Time_F = False
             For k = 1 To InText.Length - 5
@@ -679,7 +678,7 @@ Public Class Form1
             OutText_D = OutText_D + txtDataReceived.Text
             f4Time = 0
             Dim InText As String
-            InText = String.Copy(txtDataReceived.Text)
+            InText = txtDataReceived.Text
             txtDataReceived.AppendText("END!!" & vbCrLf)
             f4Time_F = False
             For k = 1 To InText.Length - 5
@@ -828,7 +827,7 @@ Public Class Form1
             OutText_D = OutText_D + txtDataReceived.Text
             f4Time = 0
             Dim InText As String
-            InText = String.Copy(txtDataReceived.Text)
+            InText = txtDataReceived.Text
             txtDataReceived.AppendText("END!!" & vbCrLf)
             f4Time_F = False
             For k = 1 To InText.Length - 5
@@ -852,7 +851,7 @@ Public Class Form1
                         ' tenths. Bytes 00 00 3F give &H3F0000 = 4128768, / 4096 = 1008, stored as
                         ' 10080 and printed as 1008.0. CInt rounds halves to even.
                         RCData(RCCount, 8) = CInt((sdbyte(2) * 256 * 256 + sdbyte(1) * 256 + sdbyte(0)) * 10 / 4096) '気圧(hPa)
-                        Dim wT As Integer = CInt(sdbyte(4) * 256 + sdbyte(3))
+                        Dim wT As Integer = sdbyte(4) * 256 + sdbyte(3)
                         ' wT is a signed 16-bit value, low byte first, stored in tenths as 425 +
                         ' wT / 48. Bytes D0 D5 give &HD5D0 = 54736, that is -10800, and 425 - 225
                         ' = 200, printed as 20.0.
@@ -987,7 +986,7 @@ Public Class Form1
         Dim InText As String
         ' Runs every tick while GM is not 4 to 7 and parses the whole buffer each time. NowStrData
         ' only grows while GM = 0.
-        InText = String.Copy(NowStrData)
+        InText = NowStrData
         RCCount = 0
         Dim parsedLength As Integer = 0
         ' Only a frame that reaches one past its last field is parsed, so a trailing partial
@@ -1009,7 +1008,7 @@ Public Class Form1
                     sdbyte(3) = CByte("&H" & Mid(InText, CInt(k + 85), 2)) '温度2(16bit)
                     sdbyte(4) = CByte("&H" & Mid(InText, CInt(k + 87), 2))
                     RCData(RCCount, 8) = CInt((sdbyte(2) * 256 * 256 + sdbyte(1) * 256 + sdbyte(0)) * 10 / 4096) '気圧(hPa)
-                    Dim wT As Integer = CInt(sdbyte(4) * 256 + sdbyte(3))
+                    Dim wT As Integer = sdbyte(4) * 256 + sdbyte(3)
                     If wT >= 32768 Then
                         RCData(RCCount, 9) = CInt(425 + (wT - 65536) / 48)
                     Else
@@ -1059,7 +1058,6 @@ Public Class Form1
         Dim LBCC, LBCC0, LBCC1 As Byte
         Dim i As Object
         Dim IDText As String
-        Dim InByte(256) As Byte
         IDText = "7880" & "01" & "0001" & "BB" & TextBox2.Text & "CCCCDDDDEEEE"
         ' The UInt16 sum throws once the pairs add past 65535, about 257 bytes of FF. TextBox2
         ' must hold hex digits, else CInt throws, and an even count of them. With an odd count the
